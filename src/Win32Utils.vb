@@ -316,9 +316,8 @@ Public Class Win32Utils
         Dim N As Integer, R As Double, Temp As Double
         Dim Num2 As String
         BaseConvert = ""
-        ' Returns "Error" for empty input, BaseIn outside 2 to 36, BaseOut above 36 or a bad
-        ' digit.
-        If NumIn = "" Or BaseIn < 2 Or BaseIn > 36 Or BaseOut < 1 Or BaseOut > 36 Then
+        ' Returns "Error" for empty input, BaseIn or BaseOut outside 2 to 36 or a bad digit.
+        If NumIn = "" Or BaseIn < 2 Or BaseIn > 36 Or BaseOut < 2 Or BaseOut > 36 Then
             BaseConvert = "Error"
             Exit Function
         End If
@@ -360,7 +359,7 @@ Public Class Win32Utils
             R = NumOut - Int(NumOut / Temp) * Temp
             NumOut = (NumOut - R) / BaseOut
             If R >= 10 Then
-                C = Chr$(R + 55)
+                C = Chr(R + 55)
             Else
                 ' Str$ puts a leading space before non-negative numbers, and Right$ drops it.
                 C = Right$(Str$(R), Len(Str$(R)) - 1)
