@@ -274,7 +274,9 @@ Public Class Win32Utils
         Return clv
     End Function
     Public Shared Sub SetHelpProperty(ByVal ASender As Control, ByRef AHlpProvider As HelpProvider, ByVal AHlpKeyWord As String)
-
+        AHlpProvider.SetHelpKeyword(ASender, AHlpKeyWord)
+        ' Mono's SetHelpKeyword leaves ShowHelp off.
+        AHlpProvider.SetShowHelp(ASender, True)
     End Sub
     Public Shared Sub SetWindowScreenPosition(ByRef AControl As Control)
         Dim parentHeight As Integer, parentWidth As Integer
@@ -635,8 +637,8 @@ Public Class Win32Utils
         Return New Bitmap(New System.IO.MemoryStream(DirectCast(AImage, Byte())))
     End Function
     ''' <summary>
-    ''' Returns KeyValue plus a block offset of 300 to 2100 per modifier combination. Shift+Alt+F1
-    ''' gives 1500 + 112 = 1612.
+    ''' Returns the key code plus a block offset of 300 to 2100 per modifier combination.
+    ''' Shift+Alt+F1 gives 1500 + 112 = 1612.
     ''' </summary>
     Public Shared Function GetKeyNumber(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs, Optional ByVal AIgnoreKey As Boolean = False) As Integer
         Dim offset As Integer = 0
@@ -649,7 +651,7 @@ Public Class Win32Utils
             ' Modifier bits in KeyData are Shift &H10000, Ctrl &H20000 and Alt &H40000, and the
             ' key code stays below &H10000. Each later threshold overrides the earlier ones, so
             ' the combination held decides the offset. Example: Ctrl+A gives KeyData &H20041,
-            ' offset 600 plus KeyValue 65, so 665.
+            ' offset 600 plus key code 65, so 665.
             If e.KeyData >= &H10000 Then offset = 300 ' Shift
             If e.KeyData >= &H20000 Then offset = 600 ' Ctrl
             If e.KeyData >= &H30000 Then offset = 1200 'Ctrl+Shift
@@ -660,7 +662,7 @@ Public Class Win32Utils
             keyname = "Modi "
 
         End If
-        RetNum = offset + e.KeyValue
+        RetNum = offset + e.KeyCode
         Return RetNum
     End Function
 End Class

@@ -1,0 +1,48 @@
+Public Class FormsTests
+    ' Job 5
+    <Fact>
+    Public Sub SetWindowScreenPositionCentresOnScreen()
+        Dim f As New Form
+        f.Size = New Size(200, 100)
+        Win32Utils.SetWindowScreenPosition(f)
+        Assert.Equal(Screen.PrimaryScreen.Bounds.Width - 200, 2 * f.Left)
+        Assert.Equal(Screen.PrimaryScreen.Bounds.Height - 100, 2 * f.Top)
+    End Sub
+
+    ' Job 6
+    <Fact>
+    Public Sub SetWindowPositionCentresWithinParentSize()
+        Dim parent As New Panel, child As New Button
+        parent.SetBounds(50, 70, 300, 200)
+        child.Size = New Size(100, 50)
+        Win32Utils.SetWindowPosition(parent, child)
+        Assert.Equal(New Point(100, 75), child.Location)
+    End Sub
+
+    ' Job 7
+    <Fact>
+    Public Sub SetHelpPropertyGivesControlItsKeyword()
+        Dim hp As New HelpProvider, b As New Button
+        Win32Utils.SetHelpProperty(b, hp, "topic")
+        Assert.Equal("topic", hp.GetHelpKeyword(b))
+        Assert.True(hp.GetShowHelp(b))
+    End Sub
+
+    ' Job 17
+    <Fact>
+    Public Sub GetImageMakesBitmapFromPngBytes()
+        Dim ms As New MemoryStream
+        Dim data As Object
+        Using bmp As New Bitmap(3, 2)
+            bmp.Save(ms, Imaging.ImageFormat.Png)
+        End Using
+        data = ms.ToArray()
+        Assert.Equal(New Size(3, 2), Win32Utils.GetImage(data).Size)
+    End Sub
+
+    ' Job 18
+    <Fact>
+    Public Sub GetKeyNumberGivesKeyCodeWithoutModifiersHeld()
+        Assert.Equal(112, Win32Utils.GetKeyNumber(Nothing, New KeyEventArgs(Keys.F1 Or Keys.Shift)))
+    End Sub
+End Class
