@@ -6,7 +6,7 @@ Namespace Global.SBSTools
         Private mKeys As New List(Of String)
         Private mValues As New List(Of String)
 
-        ' The name is kept for callers that pass one; the helpers pass "".
+        ' The name is not used; the helpers pass "".
         Public Sub New(ByVal AName As String)
         End Sub
 
