@@ -11,7 +11,7 @@ Public Class Win32Utils
     Private Declare Sub OleTranslateColor Lib "oleaut32.dll" (ByVal clr As Long, ByVal hpal As Long, ByRef lpcolorref As Long)
     Private Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hWnd As Long, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Long) As Long
     Declare Function ShellExecuteA Lib "shell32.dll" (ByVal hWnd As IntPtr, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As IntPtr
-    Private Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As IntPtr, ByVal lpProcName As String) As Long
+    Private Declare Function GetProcAddress Lib "kernel32" (ByVal hModule As IntPtr, ByVal lpProcName As String) As IntPtr
     Private Declare Function GetModuleHandle Lib "kernel32" Alias "GetModuleHandleA" (ByVal lpModuleName As String) As IntPtr
     Private Declare Function GetCurrentProcess Lib "kernel32" () As IntPtr
     Private Declare Function IsWow64Process Lib "kernel32.dll" (ByVal hProcess As IntPtr, ByRef Wow64Process As Long) As IntPtr
@@ -521,7 +521,7 @@ Public Class Win32Utils
             Case 28 : Shr = (Value \ &H10000000)
             Case 29 : Shr = (Value \ &H20000000)
             Case 30 : Shr = (Value \ &H40000000)
-            Case 31 : Shr = (Value \ &H80000000)
+            Case 31 : Shr = (Value \ &H80000000&)
         End Select
     End Function
     ''' <summary>
@@ -579,7 +579,8 @@ Public Class Win32Utils
         procStartInfo.FileName = dirinfo.FullName
         procStartInfo.UseShellExecute = AShellExecute
         Try
-            System.Diagnostics.Process.Start(procStartInfo)
+            Using System.Diagnostics.Process.Start(procStartInfo)
+            End Using
         Catch ex As Exception
             ' Returns an empty string on success, otherwise the exception message.
             StartApplication = ex.Message
@@ -611,7 +612,7 @@ Public Class Win32Utils
 
         ' Returns True only when IsWow64Process reports the current process runs under WOW64. If
         ' kernel32 does not export that function, the result stays False.
-        If res > 0 Then
+        If res <> 0 Then
             IsWow64Process(GetCurrentProcess, Is64bit)
         End If
     End Function

@@ -13,7 +13,10 @@ Public Class ConvertTests
         Assert.Equal("Error", Win32Utils.BaseConvert("", 10, 2))
         Assert.Equal("Error", Win32Utils.BaseConvert("1", 1, 10))
         Assert.Equal("Error", Win32Utils.BaseConvert("1", 37, 10))
-        Assert.Equal("Error", Win32Utils.BaseConvert("5", 10, 1))
+        ' Output base 1 once looped forever, so it runs on its own task with a time limit.
+        Dim baseOne = Task.Run(Function() Win32Utils.BaseConvert("5", 10, 1))
+        Assert.True(baseOne.Wait(10000))
+        Assert.Equal("Error", baseOne.Result)
         Assert.Equal("Error", Win32Utils.BaseConvert("5", 10, 37))
         Assert.Equal("Error", Win32Utils.BaseConvert("2", 2, 10))
         Assert.Equal("Error", Win32Utils.BaseConvert("1-", 10, 2))
