@@ -1,5 +1,4 @@
 Public Class ConvertTests
-    ' Job 8
     <Fact>
     Public Sub BaseConvertConvertsBetweenBases()
         Assert.Equal("255", Win32Utils.BaseConvert("ff", 16, 10))
@@ -22,7 +21,6 @@ Public Class ConvertTests
         Assert.Equal("Error", Win32Utils.BaseConvert("1-", 10, 2))
     End Sub
 
-    ' Job 9
     <Fact>
     Public Sub HexColourConvertsBothWays()
         Dim s As String = "#FFF"
@@ -38,7 +36,6 @@ Public Class ConvertTests
         Assert.Equal(Color.Transparent, Win32Utils.hextocolor(""))
     End Sub
 
-    ' Job 10
     <Fact>
     Public Sub TextAndNumbersConvertToHex()
         Assert.Equal("410A", Win32Utils.strAscHex("A" & vbLf))
@@ -47,7 +44,6 @@ Public Class ConvertTests
         Assert.Equal("12345", Win32Utils.IntotHex(&H12345, 2))
     End Sub
 
-    ' Job 11
     <Fact>
     Public Sub ShiftsWorkOn32Bits()
         Assert.Equal(&H123L, Win32Utils.Shr(&H1234, 4))

@@ -1,5 +1,4 @@
 Public Class FormsTests
-    ' Job 5
     <Fact>
     Public Sub SetWindowScreenPositionCentresOnScreen()
         Dim f As New Form
@@ -9,7 +8,6 @@ Public Class FormsTests
         Assert.Equal(Screen.PrimaryScreen.Bounds.Height - 100, 2 * f.Top)
     End Sub
 
-    ' Job 6
     <Fact>
     Public Sub SetWindowPositionCentresWithinParentSize()
         Dim parent As New Panel, child As New Button
@@ -19,7 +17,6 @@ Public Class FormsTests
         Assert.Equal(New Point(100, 75), child.Location)
     End Sub
 
-    ' Job 7
     <Fact>
     Public Sub SetHelpPropertyGivesControlItsKeyword()
         Dim hp As New HelpProvider, b As New Button
@@ -28,7 +25,6 @@ Public Class FormsTests
         Assert.True(hp.GetShowHelp(b))
     End Sub
 
-    ' Job 17
     <Fact>
     Public Sub GetImageMakesBitmapFromPngBytes()
         Dim ms As New MemoryStream
@@ -40,7 +36,6 @@ Public Class FormsTests
         Assert.Equal(New Size(3, 2), Win32Utils.GetImage(data).Size)
     End Sub
 
-    ' Job 18
     <Fact>
     Public Sub GetKeyNumberGivesKeyCodeWithoutModifiersHeld()
         Assert.Equal(112, Win32Utils.GetKeyNumber(Nothing, New KeyEventArgs(Keys.F1 Or Keys.Shift)))

@@ -24,7 +24,6 @@ Public Class ProcessTests
         Return False
     End Function
 
-    ' Job 12
     <Fact>
     Public Sub StartApplicationStartsProgramOrReportsError()
         Dim folder As String = NewFolder()
@@ -34,7 +33,6 @@ Public Class ProcessTests
         Assert.NotEqual("", Win32Utils.StartApplication(Path.Combine(folder, "missing")))
     End Sub
 
-    ' Job 13
     <Fact>
     Public Sub StartApplicationOskStartsKeyboardInAppPath()
         Dim bin As String = NewFolder(), app As String = NewFolder()
@@ -49,13 +47,11 @@ Public Class ProcessTests
         Assert.True(Appears(Path.Combine(app, "osk-started")))
     End Sub
 
-    ' Job 14
     <Fact>
     Public Sub Is64bitIsFalseInA64BitProcess()
         Assert.False(Win32Utils.Is64bit())
     End Sub
 
-    ' Job 15
     <Fact>
     Public Sub KillApplicationEndsProgramByName()
         Dim copy As String = Path.Combine(NewFolder(), "w32ukill")
@@ -68,7 +64,6 @@ Public Class ProcessTests
         Assert.True(proc.WaitForExit(5000))
     End Sub
 
-    ' Job 16
     <Fact>
     Public Sub GetSystemVariableReadsEnvironment()
         Environment.SetEnvironmentVariable("W32U_TEST", "value")

@@ -24,7 +24,6 @@ Public Class XmlTests
         "<group2><db><Port>2</Port></db></group2>" &
         "</root>"
 
-    ' Job 1
     <Fact>
     Public Sub GetXmlParamJoinsNamedElementsOfEachRecord()
         Dim col As Collection
@@ -41,7 +40,6 @@ Public Class XmlTests
         Assert.Equal(0, Win32Utils.GetXmlParam(ReadText("<Root><record><Name>abc</Name></record></Root>"), "name", "", "").Count)
     End Sub
 
-    ' Job 2
     <Fact>
     Public Sub GetXmlFieldParamFindsFieldByNameAndAlias()
         Dim clv As CollectionVars
@@ -56,7 +54,6 @@ Public Class XmlTests
         Assert.Null(Win32Utils.GetXmlFieldParam(ReadText(Fields), "Amount", "", "field"))
     End Sub
 
-    ' Job 3
     <Fact>
     Public Sub GetXmlFieldsMergesEverySectionOfEveryGroup()
         Dim clv As CollectionVars = Nothing
@@ -74,7 +71,6 @@ Public Class XmlTests
         Assert.Null(clv)
     End Sub
 
-    ' Job 4
     <Fact>
     Public Sub GetXMlNodeListSelectsByXPath()
         Dim xnl As XmlNodeList
