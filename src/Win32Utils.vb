@@ -88,8 +88,8 @@ Public Class Win32Utils
         Return col
     End Function
     Public Shared Function GetXmlFieldParam(ByRef AXNL As XmlNodeList, ByVal AFieldName As String, ByVal AAlias As String, ByVal AAttribut As String) As CollectionVars
-        Dim xNL As XmlNodeList, PNode As XmlNode
-        Dim xn, XN1 As XmlNode
+        Dim xnl As XmlNodeList, PNode As XmlNode
+        Dim xn, xn1 As XmlNode
         Dim clv As CollectionVars = Nothing
         Dim found As Boolean = False, valtoadd As Object = Nothing
         Dim valFieldname As String = "", valAlias As String = ""
@@ -152,7 +152,7 @@ Public Class Win32Utils
         Return clv
     End Function
     Public Shared Sub GetXmlFields(ByRef AXNL As XmlNodeList, ByRef Aclv As CollectionVars)
-        Dim xn, XN1 As XmlNode
+        Dim xn, xn1 As XmlNode
         Dim found As Boolean = False, nodefound As Boolean = False, valtoadd As Object = Nothing
 
         xn = AXNL(0)
@@ -188,7 +188,7 @@ Public Class Win32Utils
     End Sub
     Public Shared Sub GetXmlFieldsSection(ByRef AXNL As XmlNodeList, ByRef ASection As String, ByRef Aclv As CollectionVars)
         Dim x As Integer
-        Dim xn, XN1 As XmlNode
+        Dim xn, xn1 As XmlNode
         Dim found As Boolean = False, nodefound As Boolean = False, valtoadd As Object = Nothing
 
         xn = AXNL(0)
@@ -279,34 +279,32 @@ Public Class Win32Utils
         AHlpProvider.SetShowHelp(ASender, True)
     End Sub
     Public Shared Sub SetWindowScreenPosition(ByRef AControl As Control)
-        Dim parentHeight As Integer, parentWidth As Integer
+        Dim parentWidth As Integer, parentHeight As Integer
         Dim Top, Left As Integer
 
-        ' parentHeight holds the screen width and feeds Left; parentWidth holds the height and
-        ' feeds Top. Example: for a 1920x1080 screen and an 800x600 control, Left = 560 and Top =
-        ' 240.
-        parentHeight = Screen.PrimaryScreen.Bounds.Width
-        parentWidth = Screen.PrimaryScreen.Bounds.Height
+        ' Example: for a 1920x1080 screen and an 800x600 control, Left = 560 and Top = 240.
+        parentWidth = Screen.PrimaryScreen.Bounds.Width
+        parentHeight = Screen.PrimaryScreen.Bounds.Height
 
         ' The / result is a Double. Assigning it to Integer rounds half to even, and the result is
         ' negative when the control is larger than the area.
-        Top = (parentWidth - AControl.Height) / 2
-        Left = (parentHeight - AControl.Width) / 2
+        Top = (parentHeight - AControl.Height) / 2
+        Left = (parentWidth - AControl.Width) / 2
 
         AControl.Top = Top
         AControl.Left = Left
     End Sub
     Public Shared Sub SetWindowPosition(ByRef AParentControl As Control, ByRef AControl As Control)
 
-        Dim parentHeight As Integer, parentWidth As Integer
+        Dim parentWidth As Integer, parentHeight As Integer
         Dim Top, Left As Integer
 
         ' Only the parent's size is used; its position is not added.
-        parentHeight = AParentControl.Width
-        parentWidth = AParentControl.Height
+        parentWidth = AParentControl.Width
+        parentHeight = AParentControl.Height
 
-        Top = (parentWidth - AControl.Height) / 2
-        Left = (parentHeight - AControl.Width) / 2
+        Top = (parentHeight - AControl.Height) / 2
+        Left = (parentWidth - AControl.Width) / 2
 
         AControl.Top = Top
         AControl.Left = Left
