@@ -23,14 +23,13 @@ Public Class Win32Utils
         xdok.Load(AFileName)
         ' Lookup is case-sensitive. Callers use only item 0, and Load throws on a missing file or
         ' malformed XML.
-        Dim XNL = xdok.GetElementsByTagName("root")
-        ReadXML = XNL
+        ReadXML = xdok.GetElementsByTagName("root")
     End Function
     Public Shared Function GetXmlParam(ByRef AXNL As XmlNodeList, ByVal AParam1 As String, ByVal AParam2 As String, ByVal AParam3 As String) As Collection
         Dim PNode As XmlNode
         Dim xn As XmlNode
         Dim col As Collection
-        Dim found As Boolean = False, nodefound As Boolean = False, valtoadd As Object = Nothing, valtoadd1 As Object = Nothing, valtoadd2 As Object = Nothing
+        Dim nodefound As Boolean = False, valtoadd As Object = Nothing, valtoadd1 As Object = Nothing, valtoadd2 As Object = Nothing
 
         col = New Collection
         ' An empty list returns Nothing for item 0, so the result is an empty collection.
@@ -91,7 +90,7 @@ Public Class Win32Utils
         Dim xnl As XmlNodeList, PNode As XmlNode
         Dim xn, xn1 As XmlNode
         Dim clv As CollectionVars = Nothing
-        Dim found As Boolean = False, valtoadd As Object = Nothing
+        Dim found As Boolean = False
         Dim valFieldname As String = "", valAlias As String = ""
         xn = AXNL(0)
 
@@ -153,7 +152,7 @@ Public Class Win32Utils
     End Function
     Public Shared Sub GetXmlFields(ByRef AXNL As XmlNodeList, ByRef Aclv As CollectionVars)
         Dim xn, xn1 As XmlNode
-        Dim found As Boolean = False, nodefound As Boolean = False, valtoadd As Object = Nothing
+        Dim nodefound As Boolean = False
 
         xn = AXNL(0)
 
@@ -189,7 +188,7 @@ Public Class Win32Utils
     Public Shared Sub GetXmlFieldsSection(ByRef AXNL As XmlNodeList, ByRef ASection As String, ByRef Aclv As CollectionVars)
         Dim x As Integer
         Dim xn, xn1 As XmlNode
-        Dim found As Boolean = False, nodefound As Boolean = False, valtoadd As Object = Nothing
+        Dim nodefound As Boolean = False
 
         xn = AXNL(0)
 
@@ -262,7 +261,7 @@ Public Class Win32Utils
     End Function
     Private Shared Function ReadXMLNode(ByVal ANode As XmlNode) As CollectionVars
         Dim clv As New CollectionVars("")
-        Dim xn As XmlNode, found As Boolean = False
+        Dim xn As XmlNode
         xn = ANode.FirstChild
         Do Until xn Is Nothing
 
@@ -587,13 +586,12 @@ Public Class Win32Utils
 
     End Function
     Public Shared Function StartApplicationOsk(ByVal Hwnd As Long, ByVal AAppPath As String) As String
-        Dim hInst As Long
         If Win32Utils.Is64bit Then
             ' On WOW64, redirection is turned off so the shell can reach osk.exe in the native
             ' system folder. It is turned back on directly after the call, and these two calls
             ' must stay paired around ShellExecuteA.
             Wow64EnableWow64FsRedirection(0)
-            hInst = ShellExecuteA(Hwnd, "open", "osk.exe", "", AAppPath, 1)
+            ShellExecuteA(Hwnd, "open", "osk.exe", "", AAppPath, 1)
             Wow64EnableWow64FsRedirection(255)
         Else
             ShellExecuteA(Hwnd, "open", "osk.exe", "", AAppPath, 1)
@@ -625,10 +623,8 @@ Public Class Win32Utils
         End If
     End Sub
     Public Shared Function GetSystemVariable(ByVal AVarname As String) As String
-        Dim s As String
         ' Returns Nothing when the variable is not set.
-        s = Environment.GetEnvironmentVariable(AVarname)
-        Return s
+        Return Environment.GetEnvironmentVariable(AVarname)
     End Function
     Public Shared Function GetImage(ByRef AImage As Object) As Drawing.Bitmap
         ' AImage must be a Byte array. The stream stays open because a Bitmap built from a stream
@@ -641,9 +637,6 @@ Public Class Win32Utils
     ''' </summary>
     Public Shared Function GetKeyNumber(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs, Optional ByVal AIgnoreKey As Boolean = False) As Integer
         Dim offset As Integer = 0
-        Dim RetNum As Integer = 0
-        Dim keyname As String = ""
-        RetNum = e.KeyCode
         ' Uses the live keyboard state, not e.Modifiers. When AIgnoreKey is True, Not True is 0,
         ' so the And is 0 and no offset is added.
         If (Not AIgnoreKey And System.Windows.Forms.Control.ModifierKeys) Then
@@ -658,10 +651,8 @@ Public Class Win32Utils
             If e.KeyData >= &H50000 Then offset = 1500  'Shift+Alt
             If e.KeyData >= &H60000 Then offset = 1800  'Ctrl+Alt
             If e.KeyData >= &H70000 Then offset = 2100 '"Ctrl+Alt+Shif"
-            keyname = "Modi "
 
         End If
-        RetNum = offset + e.KeyCode
-        Return RetNum
+        Return offset + e.KeyCode
     End Function
 End Class
