@@ -453,7 +453,7 @@ Public Class Win32Utils
         While AData.Length > 0
             ' Asc uses the ANSI code page, and single hex digits get a leading zero: "AB" gives
             ' "4142".
-            s = Hex(Asc(AData.Substring(0, 1).ToString()))
+            s = Hex(Asc(AData.Substring(0, 1)))
             AData = AData.Substring(1, AData.Length - 1)
             If s.Length = 1 Then
                 s = "0" & s
@@ -644,13 +644,13 @@ Public Class Win32Utils
             ' key code stays below &H10000. Each later threshold overrides the earlier ones, so
             ' the combination held decides the offset. Example: Ctrl+A gives KeyData &H20041,
             ' offset 600 plus key code 65, so 665.
-            If e.KeyData >= &H10000 Then offset = 300 ' Shift
-            If e.KeyData >= &H20000 Then offset = 600 ' Ctrl
-            If e.KeyData >= &H30000 Then offset = 1200 'Ctrl+Shift
-            If e.KeyData >= &H40000 Then offset = 900 ' Alt
-            If e.KeyData >= &H50000 Then offset = 1500  'Shift+Alt
-            If e.KeyData >= &H60000 Then offset = 1800  'Ctrl+Alt
-            If e.KeyData >= &H70000 Then offset = 2100 '"Ctrl+Alt+Shif"
+            If e.KeyData >= Keys.Shift Then offset = 300
+            If e.KeyData >= Keys.Control Then offset = 600
+            If e.KeyData >= (Keys.Control Or Keys.Shift) Then offset = 1200
+            If e.KeyData >= Keys.Alt Then offset = 900
+            If e.KeyData >= (Keys.Shift Or Keys.Alt) Then offset = 1500
+            If e.KeyData >= (Keys.Control Or Keys.Alt) Then offset = 1800
+            If e.KeyData >= (Keys.Control Or Keys.Alt Or Keys.Shift) Then offset = 2100
 
         End If
         Return offset + e.KeyCode
